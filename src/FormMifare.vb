@@ -357,6 +357,7 @@ Public Class FormMifare
     End Sub
 
     Private Sub ShowProcessStatus(ByVal sStatusMessage As String, ByVal isError As Boolean)
+        Me.lblSmartCardReaderConnection.Text = sStatusMessage
         If sStatusMessage = "" Then
             Me.lblSmartCardReaderConnection.Visible = False
         Else
@@ -365,7 +366,6 @@ Public Class FormMifare
             Else
                 Me.lblSmartCardReaderConnection.ForeColor = Color.Green
             End If
-            Me.lblSmartCardReaderConnection.Text = sStatusMessage
             Me.lblSmartCardReaderConnection.Visible = True
         End If
     End Sub

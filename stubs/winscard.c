@@ -88,7 +88,7 @@ int32_t SCardTransmit(uintptr_t hCard, const SCARD_IO_REQUEST *pioSendPci, const
 {
     static const unsigned char get_uid[] = {0xFF, 0xCA, 0x00, 0x00, 0x00};
     char reader[256];
-    unsigned char answer[34] = {0x6D, 0x00};
+    unsigned char answer[34];
     size_t answer_len = 2, uid_len;
 
     read_standin(reader, sizeof reader, answer, &uid_len);

@@ -133,6 +133,8 @@ Public Class FormMifare
 
     Private Function GetCardSerial(ByVal sReaderName As String) As String
         Dim sResult As String
+        ' The card stays connected after a read; the previous connection is closed before a new one.
+        If hCard <> IntPtr.Zero Then SCardDisconnect(hCard, SCARD_LEAVE_CARD)
         retCode = SCardConnect(hContext, sReaderName, SCARD_SHARE_SHARED, _
             SCARD_PROTOCOL_T0 Or SCARD_PROTOCOL_T1, hCard, Aprotocol)
         If (retCode <> ModWinsCard.SCARD_S_SUCCESS) Then
@@ -306,6 +308,11 @@ Public Class FormMifare
 
     End Sub
 
+    Private Sub FormMifare_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+        ' Releasing the context also closes the card connection made under it.
+        SCardReleaseContext(hContext)
+    End Sub
+
     Private Sub InitiateReaderDevice()
 
         Dim ReaderList As String
@@ -318,6 +325,7 @@ Public Class FormMifare
         Next i
         ReaderCount = 255
 
+        If hContext <> IntPtr.Zero Then SCardReleaseContext(hContext)
         retCode = SCardEstablishContext(SCARD_SCOPE_USER, 0, 0, hContext)
         If (retCode <> SCARD_S_SUCCESS) Then
         End If

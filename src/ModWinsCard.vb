@@ -8,6 +8,7 @@ Module ModWinsCard
     Public Const SCARD_SHARE_SHARED As Integer = 2
     Public Const SCARD_PROTOCOL_T0 As Integer = 1
     Public Const SCARD_PROTOCOL_T1 As Integer = 2
+    Public Const SCARD_LEAVE_CARD As Integer = 0
 
     Public Structure SCARD_IO_REQUEST
         Public dwProtocol As Integer
@@ -21,6 +22,8 @@ Module ModWinsCard
     Public Declare Function SCardEstablishContext Lib "winscard.dll" (ByVal dwScope As Integer, _
         ByVal pvReserved1 As IntPtr, ByVal pvReserved2 As IntPtr, ByRef phContext As IntPtr) As Integer
 
+    Public Declare Function SCardReleaseContext Lib "winscard.dll" (ByVal hContext As IntPtr) As Integer
+
     ' The names come back in mszReaders, which the caller fills with nulls to give it room;
     ' pcchReaders holds its capacity. mszGroups may be Nothing, so it goes as a plain pointer.
     Public Declare Ansi Function SCardListReaders Lib "winscard.dll" Alias "SCardListReadersA" ( _
@@ -30,6 +33,8 @@ Module ModWinsCard
     Public Declare Ansi Function SCardConnect Lib "winscard.dll" Alias "SCardConnectA" ( _
         ByVal hContext As IntPtr, ByVal szReader As String, ByVal dwShareMode As Integer, _
         ByVal dwPreferredProtocols As Integer, ByRef phCard As IntPtr, ByRef pdwActiveProtocol As Integer) As Integer
+
+    Public Declare Function SCardDisconnect Lib "winscard.dll" (ByVal hCard As IntPtr, ByVal dwDisposition As Integer) As Integer
 
     Public Declare Function SCardTransmit Lib "winscard.dll" (ByVal hCard As IntPtr, _
         ByRef pioSendPci As SCARD_IO_REQUEST, ByVal pbSendBuffer() As Byte, ByVal cbSendLength As Integer, _

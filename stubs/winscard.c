@@ -44,6 +44,12 @@ int32_t SCardEstablishContext(uint32_t dwScope, const void *pvReserved1, const v
     return SCARD_S_SUCCESS;
 }
 
+/* The stand-in keeps nothing per context or card, so releasing and disconnecting free nothing. */
+int32_t SCardReleaseContext(uintptr_t hContext)
+{
+    return SCARD_S_SUCCESS;
+}
+
 int32_t SCardListReadersA(uintptr_t hContext, const char *mszGroups, char *mszReaders, uint32_t *pcchReaders)
 {
     char reader[256];
@@ -78,6 +84,11 @@ int32_t SCardConnectA(uintptr_t hContext, const char *szReader, uint32_t dwShare
         return SCARD_E_NO_SMARTCARD;
     *phCard = 1;
     *pdwActiveProtocol = (dwPreferredProtocols & 2) ? 2 : 1;
+    return SCARD_S_SUCCESS;
+}
+
+int32_t SCardDisconnect(uintptr_t hCard, uint32_t dwDisposition)
+{
     return SCARD_S_SUCCESS;
 }
 

@@ -233,8 +233,9 @@ Public Class FormMifare
             Return False
         End If
 
-        ' Every fourth block (3, 7, 11 ...) is a sector trailer and is refused.
-        If (Val(sBlockId) + 1) Mod 4 = 0 Then
+        ' The block id is hex, as in Step 2. Every fourth block (3, 7, B ...) is a sector trailer
+        ' and is refused.
+        If (Val("&H" & sBlockId) + 1) Mod 4 = 0 Then
             MsgBox("This block is for Sector Trailer. Can not be edited")
             Return False
         End If

@@ -248,19 +248,12 @@ Public Class FormMifare
         SendBuff(4) = &H6 ' Lc
 
         ' Each key field is one byte in hex, so "FF" gives 255.
-        Dim z1 As Integer = Val("&H" & sKey1)
-        Dim z2 As Integer = Val("&H" & sKey2)
-        Dim z3 As Integer = Val("&H" & sKey3)
-        Dim z4 As Integer = Val("&H" & sKey4)
-        Dim z5 As Integer = Val("&H" & sKey5)
-        Dim z6 As Integer = Val("&H" & sKey6)
-
-        SendBuff(5) = z1
-        SendBuff(6) = z2
-        SendBuff(7) = z3
-        SendBuff(8) = z4
-        SendBuff(9) = z5
-        SendBuff(10) = z6
+        SendBuff(5) = Val("&H" & sKey1)
+        SendBuff(6) = Val("&H" & sKey2)
+        SendBuff(7) = Val("&H" & sKey3)
+        SendBuff(8) = Val("&H" & sKey4)
+        SendBuff(9) = Val("&H" & sKey5)
+        SendBuff(10) = Val("&H" & sKey6)
 
         ' The header is 5 bytes and Lc is 6 key bytes, so the length is 11.
         sendBuffLen = SendBuff(4) + 5
@@ -272,7 +265,6 @@ Public Class FormMifare
         End If
 
         ' Step 2: Authenticate
-        Dim sBlockNo1 As Integer = Val("&H" & sBlockId)
         ClearBuffers()
         SendBuff(0) = &HFF
         SendBuff(1) = &H86
@@ -282,7 +274,7 @@ Public Class FormMifare
 
         SendBuff(5) = &H1
         SendBuff(6) = &H0
-        SendBuff(7) = sBlockNo1
+        SendBuff(7) = Val("&H" & sBlockId)
         SendBuff(8) = &H60
         SendBuff(9) = &H20
 

@@ -82,10 +82,6 @@ Public Class FormMifare
     Private Function DoReadCard() As Boolean
 
         Try
-            Dim sNum As String = String.Empty
-            Dim sSerial As String = String.Empty
-
-
             txtCardNo.Text = GetCardSerial(cmbReader.Text)
             If txtCardNo.Text = "" Then
                 Me.ShowProcessStatus("Wrist Band Not Detected.", True)
@@ -193,8 +189,6 @@ Public Class FormMifare
     Private Sub PerformTransmitAPDU(ByRef apdu As APDURec, ByVal SendBuffLen As Byte, ByVal RecvBuffLen As Byte, ByVal DataFlag As Boolean)
         Dim pioSendRequest As SCARD_IO_REQUEST
         Dim pioRecvRequest As SCARD_IO_REQUEST
-        Dim i As Integer
-        Dim tmpStr As String
 
         pioSendRequest.dwProtocol = Aprotocol
         pioSendRequest.cbPciLength = Len(pioSendRequest)
@@ -204,21 +198,6 @@ Public Class FormMifare
         pioRecvRequest.cbPciLength = Len(pioRecvRequest)
 
         retCode = SCardTransmit(hCard, pioSendRequest, SendBuff, SendBuffLen, pioRecvRequest, RecvBuff, RecvBuffLen)
-
-        If (retCode <> ModWinsCard.SCARD_S_SUCCESS) Then
-            Return
-        End If
-
-        tmpStr = ""
-        For i = 0 To SendBuffLen - 1
-            tmpStr = tmpStr & " " & String.Format("{0:X2}", SendBuff(i))
-        Next
-
-        tmpStr = ""
-        For i = 0 To RecvBuffLen - 1
-            tmpStr = tmpStr & " " & String.Format("{0:X2}", RecvBuff(i))
-        Next
-
     End Sub
 
     Private Function GetAuthenticate(ByVal sBlockId As String, ByVal sKey1 As String, ByVal sKey2 As String, ByVal sKey3 As String, ByVal sKey4 As String, ByVal sKey5 As String, ByVal sKey6 As String) As Boolean
